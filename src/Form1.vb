@@ -16,7 +16,7 @@ Public Class Form1
                     .Subject = "Laptop Damage Alert" & System.Environment.MachineName.ToString
                     .Body = "User " & System.Environment.UserName.ToString & " has reported that Machine " & System.Environment.MachineName.ToString & " is damaged"
                 End With
-                Dim SMTP As New Net.Mail.SmtpClient("10.49.60.20")
+                Dim SMTP As New Net.Mail.SmtpClient()
                 ' Send blocks until the server accepts the message, so the exit below waits for
                 ' it.
                 SMTP.Send(ServiceAlertMail)
