@@ -43,10 +43,10 @@ Public Class ProgramTests
             For Each Button As String In Buttons
                 ' Waits until the question that was answered is gone, so that the next button
                 ' found belongs to the next question.
-                Dim Search As String = "search --sync --onlyvisible --name ""^" & Button & "$"""
-                Dim Window As String = Xdotool(Search).Trim
+                Dim Visible As String = "--onlyvisible --name ""^" & Button & "$"""
+                Dim Window As String = Xdotool("search --sync " & Visible).Trim
                 Xdotool("mousemove --window " & Window & " 10 10 click 1")
-                Do While Xdotool(Search.Replace("--sync ", "")).Split(ChrW(10)).Contains(Window)
+                Do While Xdotool("search " & Visible).Split(ChrW(10)).Contains(Window)
                 Loop
             Next
             Assert.True(App.WaitForExit(30000), "the program did not end by itself")
