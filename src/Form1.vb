@@ -18,8 +18,11 @@ Public Class Form1
                 End With
                 Dim SMTP As New Net.Mail.SmtpClient()
                 ' Send blocks until the server accepts the message, so the exit below waits for
-                ' it.
-                SMTP.Send(ServiceAlertMail)
+                ' it; an unreachable or refusing server still lets the program close quietly.
+                Try
+                    SMTP.Send(ServiceAlertMail)
+                Catch ex As Net.Mail.SmtpException
+                End Try
             End If
         End If
         ' Runs whichever answer is given, so the app always closes after the questions without the

@@ -28,16 +28,23 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
+    Public Sub YesThenYesClosesQuietlyWhenTheMailServerIsDown()
+        Server.Stop()
+        Assert.Equal(0, Answer("Yes", "Yes"))
+    End Sub
+
+    <Fact>
     Public Sub YesThenNoSendsNothing()
         Assert.Equal(0, Answer("Yes", "No"))
         Assert.Equal(0, Server.ReceivedEmailCount)
     End Sub
 
     ' Writes the program's whole config, starts it, clicks the buttons in turn, and returns its exit
-    ' code once it ends by itself.
+    ' code once it ends by itself, having printed nothing.
     Private Function Answer(ParamArray Buttons() As String) As Integer
         File.WriteAllText(Program & ".config", "<configuration><system.net><mailSettings><smtp><network host=""127.0.0.1"" port=""" & Server.Configuration.Port & """ /></smtp></mailSettings></system.net></configuration>")
-        Dim App As Process = Process.Start(New ProcessStartInfo("mono", """" & Program & """") With {.UseShellExecute = False})
+        Dim App As Process = Process.Start(New ProcessStartInfo("mono", """" & Program & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim Printed As Task(Of String) = App.StandardOutput.ReadToEndAsync
         Try
             Xdotool("search --sync --onlyvisible --name ""^Hillcrest School$""")
             For Each Button As String In Buttons
@@ -50,6 +57,7 @@ Public Class ProgramTests
                 Loop
             Next
             Assert.True(App.WaitForExit(30000), "the program did not end by itself")
+            Assert.Equal("", Printed.Result)
             Return App.ExitCode
         Finally
             If Not App.HasExited Then App.Kill()
