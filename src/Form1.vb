@@ -11,8 +11,8 @@ Public Class Form1
                 With ServiceAlertMail
                     .From = New Net.Mail.MailAddress("DAMAGE_ALERT@HILLCREST-SCHOOL.EXAMPLE")
                     .To.Add("LaptopAlerts@hillcrest-school.example")
-                    .Subject = "Laptop Damage Alert" & System.Environment.MachineName.ToString
-                    .Body = "User " & System.Environment.UserName.ToString & " has reported that Machine " & System.Environment.MachineName.ToString & " is damaged"
+                    .Subject = "Laptop Damage Alert" & System.Environment.MachineName
+                    .Body = "User " & System.Environment.UserName & " has reported that Machine " & System.Environment.MachineName & " is damaged"
                 End With
                 Dim SMTP As New Net.Mail.SmtpClient()
                 ' Send blocks until the server accepts the message, so the exit below waits for
